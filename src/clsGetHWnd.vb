@@ -55,7 +55,7 @@ Public Class clsGetHWnd
 #Region "内部関数"
     'Windowハンドルを取得する関数
     Private Declare Function FindWindow Lib "user32" Alias "FindWindowA" ( _
-        ByVal lpClassName As String, ByVal lpWindowName As String) As Int32
+        <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpClassName As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpWindowName As String) As Int32
 
     'Windowのプロセスを取得する関数
     Private Declare Function GetWindowThreadProcessId Lib "user32" ( _
