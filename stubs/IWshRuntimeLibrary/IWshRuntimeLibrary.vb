@@ -93,7 +93,7 @@ Namespace IWshRuntimeLibrary
                 w.Write(0)                  ' FileSize
                 w.Write(iconIndex)
                 w.Write(1)                  ' ShowCommand: SW_SHOWNORMAL
-                w.Write(New Byte(9) {})     ' HotKey and the reserved fields
+                w.Write(New Byte(11) {})    ' HotKey and the reserved fields
                 ' LinkInfo: a VolumeID (fixed drive, no label) and the local base path
                 If (flags And HasLinkInfo) <> 0 Then
                     Dim basePath As Byte() = Encoding.Default.GetBytes(target)
