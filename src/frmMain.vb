@@ -312,6 +312,8 @@ Public Class frmMain
 			End If
 
 			nicMain.Icon = Nothing
+			' Under Mono a tray icon with no icon stays in the tray, and at exit it blocks the runtime.
+			nicMain.Visible = False
 			modLog.WriteTraceLog(FuncNM & "-----END-----", Nothing)
 		Catch ex As Exception
 			SystemError(FuncNM & "." & FuncID, ex)
