@@ -35,6 +35,9 @@ Public Class ShortcutScreenTests
             Assert.True(p.WaitForExit(10000))
             Assert.Contains("frmShortcut-----START-----", app.Log())
             Assert.Contains("frmShortcut-----END-----", app.Log())
+            Dim link = DirectCast(New IWshRuntimeLibrary.WshShellClass().CreateShortcut(app.Dir & "tray.lnk"), IWshRuntimeLibrary.WshShortcut)
+            Assert.Equal(app.Target & ",0", link.IconLocation)
+            Assert.Equal(app.Dir.TrimEnd("/"c), link.WorkingDirectory)
 
             ' The shortcut starts TaskTrayExec with the program, which hands over to the copy it starts.
             p = app.Start(app.Dir & "tray.lnk")
