@@ -1,5 +1,3 @@
-Imports System.Threading
-
 ' Runs TaskTrayExec as a user does: a copy of the program in a folder of its own, with the win32
 ' stand-ins beside it, started with mono on the test display (DISPLAY), whose system tray (trayer)
 ' sits at the top right of the screen. target.sh there records its arguments and opens a window.

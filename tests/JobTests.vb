@@ -20,7 +20,7 @@ Public Class ShortcutScreenTests
         Using app As New AppRun()
             Dim p As Process = app.Start()
             Assert.True(AppRun.WaitFor(Function() AppRun.Window("Shortcut Making - TaskTrayExec") <> ""))
-            Assert.True(File.Exists(app.Dir & "Env/Env.xml"))
+            Assert.True(AppRun.WaitFor(Function() File.Exists(app.Dir & "Env/Env.xml")))
             AppRun.Click("...")
             Assert.True(AppRun.WaitFor(Function() AppRun.Window("Open") <> ""))
             AppRun.TypeLine(app.Target)

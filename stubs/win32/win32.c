@@ -147,7 +147,7 @@ int GetParent(int hwnd)
 {
     Window root, parent = 0, *children = NULL;
     unsigned int n;
-    if (!display() || property(hwnd, wm_state, wm_state) != -1)
+    if (!display() || property((Window)(unsigned int)hwnd, wm_state, wm_state) != -1)
         return 0;
     if (XQueryTree(dpy, (Window)(unsigned int)hwnd, &root, &parent, &children, &n) && children)
         XFree(children);
