@@ -52,6 +52,15 @@ Public Class AppRun
         Return File.Exists(Dir & "target.pid") AndAlso Run("ps", "-o stat= -p " & File.ReadAllText(Dir & "target.pid").Trim).StartsWith("S")
     End Function
 
+    ' Waits for the program's message box, checks the log's line about it, answers it, and waits
+    ' for the program to end.
+    Public Sub AnswerMessageAndEnd(ByVal p As Process, ByVal logged As String)
+        Assert.True(WaitFor(Function() Window("TaskTrayExec") <> ""))
+        Assert.Contains(logged, Log())
+        Press("TaskTrayExec", "Return")
+        Assert.True(p.WaitForExit(10000))
+    End Sub
+
     Public Shared Function Run(ByVal program As String, ByVal arguments As String) As String
         Dim psi As New ProcessStartInfo(program, arguments)
         psi.UseShellExecute = False

@@ -8,10 +8,7 @@ Public Class ShortcutScreenTests
     Public Sub WithoutLicenseShowsLicenseErrorAndEnds()
         Using app As New AppRun(evaluation:=False)
             Dim p As Process = app.Start()
-            Assert.True(AppRun.WaitFor(Function() AppRun.Window("TaskTrayExec") <> ""))
-            Assert.Contains("frmShortcut.frmShortcut_Load-----License Error-----", app.Log())
-            AppRun.Press("TaskTrayExec", "Return")
-            Assert.True(p.WaitForExit(10000))
+            app.AnswerMessageAndEnd(p, "frmShortcut.frmShortcut_Load-----License Error-----")
         End Using
     End Sub
 
@@ -182,10 +179,7 @@ Public Class TrayTests
     Public Sub MissingTargetShowsExecuteErrorAndEnds()
         Using app As New AppRun()
             Dim p As Process = app.Start(app.Dir & "missing.txt")
-            Assert.True(AppRun.WaitFor(Function() AppRun.Window("TaskTrayExec") <> ""))
-            Assert.Contains("frmMain.frmMain_Load", app.Log())
-            AppRun.Press("TaskTrayExec", "Return")
-            Assert.True(p.WaitForExit(10000))
+            app.AnswerMessageAndEnd(p, "frmMain.frmMain_Load")
         End Using
     End Sub
 

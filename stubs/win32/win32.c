@@ -27,6 +27,7 @@
 #define WM_GETTEXT 0x0D
 #define WM_CLOSE 0x10
 #define IconicState 3
+#define XID(hwnd) ((Window)(unsigned int)(hwnd))
 
 static Display *dpy;
 static Atom wm_state, net_wm_pid, wm_protocols, wm_delete_window;
@@ -136,7 +137,7 @@ int GetWindow(int hwnd, int cmd)
         return 0;
     for (int pass = 0; pass < 2; pass++) {
         for (unsigned int i = 0; i < toplevel_count; i++)
-            if (toplevels[i] == (Window)(unsigned int)hwnd)
+            if (toplevels[i] == XID(hwnd))
                 return i + 1 < toplevel_count ? (int)toplevels[i + 1] : 0;
         list_toplevels();
     }
@@ -147,9 +148,9 @@ int GetParent(int hwnd)
 {
     Window root, parent = 0, *children = NULL;
     unsigned int n;
-    if (!display() || property((Window)(unsigned int)hwnd, wm_state, wm_state) != -1)
+    if (!display() || property(XID(hwnd), wm_state, wm_state) != -1)
         return 0;
-    if (XQueryTree(dpy, (Window)(unsigned int)hwnd, &root, &parent, &children, &n) && children)
+    if (XQueryTree(dpy, XID(hwnd), &root, &parent, &children, &n) && children)
         XFree(children);
     return parent == root ? 0 : (int)parent;
 }
@@ -157,18 +158,18 @@ int GetParent(int hwnd)
 int IsWindowVisible(int hwnd)
 {
     XWindowAttributes attributes;
-    return display() && XGetWindowAttributes(dpy, (Window)(unsigned int)hwnd, &attributes)
+    return display() && XGetWindowAttributes(dpy, XID(hwnd), &attributes)
         && attributes.map_state == IsViewable;
 }
 
 int IsIconic(int hwnd)
 {
-    return display() && property((Window)(unsigned int)hwnd, wm_state, wm_state) == IconicState;
+    return display() && property(XID(hwnd), wm_state, wm_state) == IconicState;
 }
 
 int GetWindowThreadProcessId(int hwnd, int *process_id)
 {
-    long pid = display() ? property((Window)(unsigned int)hwnd, net_wm_pid, XA_CARDINAL) : -1;
+    long pid = display() ? property(XID(hwnd), net_wm_pid, XA_CARDINAL) : -1;
     if (process_id)
         *process_id = pid == -1 ? 0 : (int)pid;
     return pid == -1 ? 0 : (int)pid;
@@ -181,9 +182,9 @@ int ShowWindow(int hwnd, int cmd)
     if (!dpy)
         return 0;
     if (cmd == SW_HIDE)
-        XWithdrawWindow(dpy, (Window)(unsigned int)hwnd, DefaultScreen(dpy));
+        XWithdrawWindow(dpy, XID(hwnd), DefaultScreen(dpy));
     else
-        XMapWindow(dpy, (Window)(unsigned int)hwnd);
+        XMapWindow(dpy, XID(hwnd));
     XSync(dpy, False);
     return was_visible;
 }
@@ -198,8 +199,8 @@ int SetForegroundWindow(int hwnd)
 {
     if (!display())
         return 0;
-    XRaiseWindow(dpy, frame_of((Window)(unsigned int)hwnd));
-    XSetInputFocus(dpy, (Window)(unsigned int)hwnd, RevertToParent, CurrentTime);
+    XRaiseWindow(dpy, frame_of(XID(hwnd)));
+    XSetInputFocus(dpy, XID(hwnd), RevertToParent, CurrentTime);
     XSync(dpy, False);
     return 1;
 }
@@ -212,7 +213,7 @@ int SendMessageA(int hwnd, int msg, int wparam, void *lparam)
     if (msg == WM_GETTEXT && lparam && wparam > 0) {
         char *title = NULL;
         int length = 0;
-        if (XFetchName(dpy, (Window)(unsigned int)hwnd, &title) && title) {
+        if (XFetchName(dpy, XID(hwnd), &title) && title) {
             length = strlen(title) < (size_t)wparam ? (int)strlen(title) : wparam - 1;
             memcpy(lparam, title, length);
             XFree(title);
@@ -223,12 +224,12 @@ int SendMessageA(int hwnd, int msg, int wparam, void *lparam)
     if (msg == WM_CLOSE) {
         XEvent event = {0};
         event.xclient.type = ClientMessage;
-        event.xclient.window = (Window)(unsigned int)hwnd;
+        event.xclient.window = XID(hwnd);
         event.xclient.message_type = wm_protocols;
         event.xclient.format = 32;
         event.xclient.data.l[0] = wm_delete_window;
         event.xclient.data.l[1] = CurrentTime;
-        XSendEvent(dpy, (Window)(unsigned int)hwnd, False, NoEventMask, &event);
+        XSendEvent(dpy, XID(hwnd), False, NoEventMask, &event);
         XSync(dpy, False);
     }
     return 0;
