@@ -236,6 +236,7 @@ Public Class frmMain
 				sw = New System.IO.StreamWriter(datFile, False, System.Text.Encoding.GetEncoding("Shift-JIS"))
 				sw.WriteLine(modAuto.ToString)
 			Catch ex As Exception
+				Throw
 			Finally
 				If Not (sw Is Nothing) Then
 					sw.Close()
