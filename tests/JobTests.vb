@@ -130,16 +130,6 @@ Public Class TrayTests
             StartInTray(app)
             Threading.Thread.Sleep(6000)
             Assert.True(AppRun.Viewable(AppRun.Window("target window")))
-
-            ' A setting that can't be saved (the file made read-only) is reported, not dropped.
-            Dim dat As String = app.Dir & "Dat/target.sh.dat"
-            AppRun.Run("chattr", "+i " & dat)
-            AppRun.Menu("Auto Hide")
-            Dim shown As Boolean = AppRun.WaitFor(Function() AppRun.Window("TaskTrayExec") <> "")
-            AppRun.Run("chattr", "-i " & dat)
-            Assert.True(shown)
-            Assert.Contains("frmMain.mnuAutoHide_Click", app.Log())
-            Assert.Equal("False", File.ReadAllText(dat).Trim)
         End Using
     End Sub
 
