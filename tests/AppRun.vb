@@ -100,8 +100,11 @@ Public Class AppRun
         Run("xdotool", "windowactivate --sync " & Window(title) & " key " & key)
     End Sub
 
-    ' Types into the focused control and presses Return, as in a file dialog's File name box.
-    Public Shared Sub TypeLine(ByVal text As String)
+    ' Types into the focused control of the window with this title, once that window is active and
+    ' has settled, and presses Return, as in a file dialog's File name box.
+    Public Shared Sub TypeLine(ByVal title As String, ByVal text As String)
+        WaitFor(Function() Run("xdotool", "getactivewindow") = Window(title))
+        Thread.Sleep(1000)
         Run("xdotool", "type --delay 20 """ & text.Replace("""", "\""") & """")
         Run("xdotool", "key Return")
     End Sub
