@@ -14,12 +14,12 @@ Public Class clsGetHWnd
     End Function
 
     'インスタンスを生成したプロセスIDからウィンドウハンドルを取得関数
-    Public Shared Function GetWinHandle(ByVal hInstance As Long) As Integer
+    Public Shared Function GetWinHandle(ByVal procId As Long) As Integer
 
         Dim curWnd As Integer
-        Dim backWnd As Integer
-        Dim retlng As Integer
-        Dim fctlng As Integer
+        Dim foundWnd As Integer
+        Dim parentWnd As Integer
+        Dim visibleFlag As Integer
         Dim appName As String
         Dim capName As String
 
@@ -31,14 +31,14 @@ Public Class clsGetHWnd
 
         Do While curWnd <> 0
             '親ウィンドウは0、可視であれば0以外が返される
-            retlng = GetParent(curWnd)
-            fctlng = IsWindowVisible(curWnd)
+            parentWnd = GetParent(curWnd)
+            visibleFlag = IsWindowVisible(curWnd)
 
-            If retlng = 0 And fctlng <> 0 Then
+            If parentWnd = 0 And visibleFlag <> 0 Then
                 'プロセスIDのチェック
-                If hInstance = ProcIDFromWnd(curWnd) Then
+                If procId = ProcIDFromWnd(curWnd) Then
                     'プロセスIDが同じ場合
-                    backWnd = curWnd
+                    foundWnd = curWnd
                     Exit Do
                 End If
             End If
@@ -46,7 +46,7 @@ Public Class clsGetHWnd
             curWnd = GetWindow(curWnd, GW_HWNDNEXT)
         Loop
 
-        GetWinHandle = backWnd
+        GetWinHandle = foundWnd
 
     End Function
 
