@@ -134,7 +134,6 @@ Public Class frmMain
 					' The dummy file only has to exist so FindExecutable can look up the .html
 					' association. A failed write is ignored here.
 					Dim DmyPath As String = appPath & "Dummy.html"
-					Dim exePst2 As String = ""
 					Dim exePara2 As String = ""
 					Dim sw As System.IO.StreamWriter = Nothing
 					Try
@@ -150,10 +149,9 @@ Public Class frmMain
 					' the program associated with .html rather than the dummy file. The
 					' quoted-file argument it returns in exePara2 is discarded, and the shortcut's
 					' URL becomes the only argument.
-					MyFindExecutable(DmyPath, exePst2, exePara2)
+					MyFindExecutable(DmyPath, exePat2, exePara2)
 					exePara = wsLink.TargetPath
 					exePath = DmyPath
-					exePat2 = exePst2
 				ElseIf System.IO.Path.GetExtension(exePath).ToLower <> ".exe" Then
 					' For any other document, the associated program is started with the quoted
 					' document as its only argument. Arguments from the command line are replaced.
@@ -285,17 +283,15 @@ Public Class frmMain
 	''' pat2, which keys the setting file.
 	''' </summary>
 	Private Sub MyFindExecutable(ByRef path As String, ByRef pat2 As String, ByRef para As String)
-		Dim result As Integer
 		Dim exeLpRst As New System.Text.StringBuilder(1024)
-		Dim execPath As String = path
-		result = FindExecutable(execPath, Nothing, exeLpRst)
+		FindExecutable(path, Nothing, exeLpRst)
 		Dim exeName As String = exeLpRst.ToString
 		If exeName = "" Then
 		ElseIf System.IO.Path.GetExtension(exeName).ToLower = ".dll" Then
-			pat2 = exeName.ToString
+			pat2 = exeName
 		ElseIf MyGetLongPathName(exeName).ToLower <> MyGetLongPathName(path).ToLower Then
 			para = """" & path & """"
-			path = exeName.ToString
+			path = exeName
 		End If
 	End Sub
 
@@ -323,7 +319,7 @@ Public Class frmMain
 
 	Private Function MyGetLongPathName(ByVal ShortFileName As String) As String
 		Dim Wk As New System.Text.StringBuilder(1024) 'エラー対応.
-		Dim RetLongWk As Integer = GetLongPathName(ShortFileName, Wk, Wk.Capacity)
+		GetLongPathName(ShortFileName, Wk, Wk.Capacity)
 		Return Wk.ToString
 	End Function
 	<DllImport("kernel32.dll", EntryPoint:="GetLongPathName")> _
