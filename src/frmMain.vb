@@ -40,13 +40,13 @@ Public Class frmMain
 	As Integer
 
 	Private Const WM_CLOSE As Integer = &H10
-	Private Const WM_GETICON As Long = &H7F
+	Private Const WM_GETICON As Integer = &H7F
 
 	Private Const WM_GETTEXT As Integer = &HD     'メッセージの文字列を返すメッセージ
 	Private Const WM_SHOWWINDOW As Integer = &H18
 
-	Private Const ICON_SMALL As Long = 0
-	Private Const ICON_BIG As Long = 1
+	Private Const ICON_SMALL As Integer = 0
+	Private Const ICON_BIG As Integer = 1
 
 	Private Const GCL_HICON As Integer = -14
 	Private Const GCL_HICONSM As Integer = -34
@@ -56,7 +56,7 @@ Public Class frmMain
 		ByVal nIndex As Integer) _
 	As Integer
 
-	Private Declare Function GetForegroundWindow Lib "user32.dll" Alias "GetForegroundWindow" ( _
+	Private Declare Function GetForegroundWindow Lib "user32.dll" ( _
 	) _
 	As Integer
 
