@@ -233,8 +233,6 @@ Public Class frmMain
 			Try
 				sw = New System.IO.StreamWriter(datFile, False, System.Text.Encoding.GetEncoding("Shift-JIS"))
 				sw.WriteLine(modAuto.ToString)
-			Catch ex As Exception
-				Throw
 			Finally
 				If Not (sw Is Nothing) Then
 					sw.Close()
